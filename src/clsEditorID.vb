@@ -17,7 +17,6 @@ Imports System.IO
 
 <Guid("CCE896A0-2AA6-454F-983A-23B3C99EAB17"), _
  ClassInterface(ClassInterfaceType.None), _
- ComClass(clsEditorID.ClassId, clsEditorID.InterfaceId, clsEditorID.EventsId), _
  ProgId("EditorID.clsEditorID")> _
 Partial Public Class clsEditorID
     Inherits BaseCommand
@@ -61,10 +60,10 @@ Partial Public Class clsEditorID
     Private Const c_sModuleFileName As String = "clsEditorID.cls"
     Private m_pApp As IApplication
     Private m_bCommandInUse As Boolean
-    Private m_docEvents As IDocumentEvents_Event
-    Private m_AVEvents As IActiveViewEvents_Event
-    Private m_editEvents As IEditEvents_Event
-    Private m_editEvents2 As IEditEvents2_Event
+    Private WithEvents m_docEvents As IDocumentEvents_Event
+    Private WithEvents m_AVEvents As IActiveViewEvents_Event
+    Private WithEvents m_editEvents As IEditEvents_Event
+    Private WithEvents m_editEvents2 As IEditEvents2_Event
     Public Shared m_pMxDoc As IMxDocument
     Public Shared m_pEditor As IEditor
     Private changes As Dictionary(Of String, String)
@@ -182,7 +181,7 @@ Partial Public Class clsEditorID
 #End Region
 
 #Region "Document Events"
-    Private Sub m_docEvents_CloseDocument()
+    Private Sub m_docEvents_CloseDocument() Handles m_docEvents.CloseDocument
         Try
             CloseDocumentEditorId()
         Catch ex As Exception
@@ -192,7 +191,7 @@ Partial Public Class clsEditorID
         End Try
     End Sub
 
-    Private Sub m_docEvents_NewDocument()
+    Private Sub m_docEvents_NewDocument() Handles m_docEvents.NewDocument
         Try
             DocNewOpenEditorId()
             m_enabled = False
@@ -201,7 +200,7 @@ Partial Public Class clsEditorID
         End Try
     End Sub
 
-    Private Sub m_docEvents_OpenDocument()
+    Private Sub m_docEvents_OpenDocument() Handles m_docEvents.OpenDocument
         Try
             DocNewOpenEditorId()
             ' Error layers named abvead_* saved with the document are removed on open.
@@ -219,7 +218,7 @@ Partial Public Class clsEditorID
 #End Region
 
 #Region "Edit Events"
-    Private Sub m_editEvents_OnChangeFeature(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject)
+    Private Sub m_editEvents_OnChangeFeature(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject) Handles m_editEvents.OnChangeFeature
         Try
             ' Edits are neither counted nor stamped while the command is off.
             If m_pOn = False Then Return
@@ -233,7 +232,7 @@ Partial Public Class clsEditorID
         End Try
     End Sub
 
-    Private Sub m_editEvents_OnCreateFeature(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject)
+    Private Sub m_editEvents_OnCreateFeature(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject) Handles m_editEvents.OnCreateFeature
         Try
             If m_pOn = False Then Return
             count_changes += 1
@@ -284,7 +283,7 @@ Partial Public Class clsEditorID
         Return added
     End Function
 
-    Private Sub m_ActiveViewEventsItemAdded(ByVal obj As Object)
+    Private Sub m_ActiveViewEventsItemAdded(ByVal obj As Object) Handles m_AVEvents.ItemAdded
         Try
             If TypeOf (obj) Is IFeatureLayer Then
                 Dim pFtrLyr As IFeatureLayer = obj
@@ -311,7 +310,7 @@ Partial Public Class clsEditorID
         End Try
     End Sub
 
-    Private Sub m_editEvents_OnDeleteFeature(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject)
+    Private Sub m_editEvents_OnDeleteFeature(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject) Handles m_editEvents.OnDeleteFeature
         Try
             Dim pFeat As IFeature = CType(obj, IFeature)
             If m_pOn = False Then
@@ -358,7 +357,7 @@ Partial Public Class clsEditorID
         End Try
     End Sub
 
-    Private Sub m_editEvents2_BeforeStopEditing(ByVal Save As Boolean)
+    Private Sub m_editEvents2_BeforeStopEditing(ByVal Save As Boolean) Handles m_editEvents2.BeforeStopEditing
         ' Quality checks run only when edits are being saved, abkontroll is enabled and the
         ' command is on.
         If Use_ABKontroll And Save And m_pOn Then RunABKontroll(False, m_pEditor, ErrDialog)
@@ -514,15 +513,10 @@ Partial Public Class clsEditorID
     End Sub
     Private Sub StopEditingEditorId()
         m_enabled = False
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pLayerFields)
         If LogAll Then LogError("ETAKId stop editing", "I")
     End Sub
     Private Sub CloseDocumentEditorId()
         Try
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pEditLayers)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_editEvents)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pEditor)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pMxDoc)
             If Not InfoDialog Is Nothing Then
                 InfoDialog.Hide()
             End If
@@ -532,6 +526,10 @@ Partial Public Class clsEditorID
             If Not ErrDialog Is Nothing Then
                 ErrDialog.Hide()
             End If
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pEditLayers)
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_editEvents)
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pEditor)
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pMxDoc)
         Catch
         End Try
     End Sub
@@ -710,6 +708,7 @@ Partial Public Class clsEditorID
             Else
                 m_pOn = True
                 fieldnames_errmsg = ""
+                If Use_ABKontroll Then Use_ABKontroll = GetABKontrollTests()
             End If
             setM_checked(m_pOn)
             FillInfoForm()
