@@ -959,7 +959,7 @@ Partial Public Class clsEditorID
                                Or FieldName = SHAPE_LENGTH_fld _
                                Or obj.Fields.Field(nL_f).Type = esriFieldType.esriFieldTypeGlobalID Then
                         totalfields -= 1
-                    Else
+                    ElseIf pRowChanges.ValueChanged(nL_f) Then
                         foundchanges += 1
                     End If
                 Next
@@ -996,9 +996,8 @@ Partial Public Class clsEditorID
             'Get username
             If Len(m_puser) > 1 Then strUser = m_puser
 
-            ' The updater and update time are written on every stamped edit, even when the only
-            ' change was an attempt to edit a protected field. m_puser is used only when it is
-            ' longer than one character; otherwise the updater is an empty string.
+            ' The updater and update time are written on every stamped edit. m_puser is used only
+            ' when it is longer than one character; otherwise the updater is an empty string.
             obj.Value(pFields.UpdaterFieldIndex) = strUser
 
             'Set time stamp
