@@ -226,12 +226,16 @@ Public Class JobTests
 
     <Fact>
     Public Sub Job16_Log()
-        Using s As New Session(log:="I " & Today.AddDays(-400) & " " & TimeOfDay & " - vana" & vbCrLf)
+        Using s As New Session()
             Utils.LogError("uus rida", "W")
+            File.AppendAllText(Utils.GetLogFileName(), "I " & Today.AddDays(-364) & " " & TimeOfDay & " - jääb" & vbCrLf & "I " & Today.AddDays(-365) & " " & TimeOfDay & " - läheb" & vbCrLf)
+            Utils.ClearLogFile()
             Dim lines = File.ReadAllLines(Utils.GetLogFileName())
-            Assert.Equal(2, lines.Length)
-            Assert.StartsWith("W " & Today, lines(1))
-            Assert.EndsWith(" - uus rida", lines(1))
+            Assert.Equal(3, lines.Length)
+            Assert.StartsWith("W " & Today, lines(0))
+            Assert.EndsWith(" - uus rida", lines(0))
+            Assert.EndsWith(" - jääb", lines(1))
+            Assert.EndsWith(" - Logifaili puhastamine: kustutatud 1 rida", lines(2))
         End Using
     End Sub
 
