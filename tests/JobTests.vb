@@ -169,8 +169,7 @@ Public Class JobTests
     <Fact>
     Public Sub Job12_QualityCheckOnSave()
         Using s As New Session()
-            My.Settings.Use_ABKontroll = True
-            My.Settings.ABK_Conffile = Path.Combine(Session.Example, "abkontroll.conf")
+            Session.UseQualityCheck()
             s.Start()
             s.Create("hooned", Session.Square(20, 20))
             s.Create("teed", New Polyline(New Point(0, 0), New Point(5, 5), New Point(5, 5)), "nimi", "Tee")

@@ -97,8 +97,7 @@ Public Class RuleTests
     <Fact>
     Public Sub AQualityCheckWithoutErrorsHidesItsDialog()
         Using s As New Session()
-            My.Settings.Use_ABKontroll = True
-            My.Settings.ABK_Conffile = Path.Combine(Session.Example, "abkontroll.conf")
+            Session.UseQualityCheck()
             s.Start()
             s.Command.ErrDialog.Show()
             s.Create("hooned", Session.Square(20, 20), "nimi", "Nimega")
@@ -112,8 +111,7 @@ Public Class RuleTests
     Public Sub AQualityCheckTurnedOnWithRakendaRunsOnSave()
         Using s As New Session()
             s.Start()
-            My.Settings.Use_ABKontroll = True
-            My.Settings.ABK_Conffile = Path.Combine(Session.Example, "abkontroll.conf")
+            Session.UseQualityCheck()
             s.Command.OnClick()
             s.Command.InfoDialog.OKButton.PerformClick()
             s.Create("hooned", Session.Square(20, 20))

@@ -59,6 +59,11 @@ Public Class Session
         End Get
     End Property
 
+    Public Shared Sub UseQualityCheck()
+        My.Settings.Use_ABKontroll = True
+        My.Settings.ABK_Conffile = Path.Combine(Example, "abkontroll.conf")
+    End Sub
+
     Public Sub Start()
         App.Editor.StartEditing(Workspace)
     End Sub

@@ -599,7 +599,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return Items.Count
         End Function
 
-        Public Sub Add(ByVal id As Integer) Implements IFIDSet.Add
+        Friend Sub Add(ByVal id As Integer)
             If Not Items.Contains(id) Then Items.Add(id)
         End Sub
 

@@ -1,7 +1,6 @@
 ' Stand-in for the host's object library (Geometry): points, polylines and polygons as point lists; no projection maths.
 Namespace ESRI.ArcGIS.Geometry
     Public Enum esriGeometryType
-        esriGeometryNull = 0
         esriGeometryPoint = 1
         esriGeometryPolyline = 3
         esriGeometryPolygon = 4

@@ -90,7 +90,6 @@ End Namespace
 Namespace ESRI.ArcGIS.Carto
     Public Enum esriSelectionResultEnum
         esriSelectionResultNew = 0
-        esriSelectionResultAdd = 1
     End Enum
 
     Public Enum esriViewDrawPhase
@@ -145,7 +144,7 @@ Namespace ESRI.ArcGIS.Carto
             If method = esriSelectionResultEnum.esriSelectionResultNew Then SelectedIDs.Clear()
             Dim rows = CType(FeatureClass, ITable).Search(filter, False)
             Dim row = rows.NextRow()
-            While row IsNot Nothing AndAlso Not (justOne AndAlso SelectedIDs.Count > 0)
+            While row IsNot Nothing
                 If Not SelectedIDs.Contains(row.OID) Then SelectedIDs.Add(row.OID)
                 row = rows.NextRow()
             End While

@@ -20,13 +20,11 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Enum
 
     Public Enum esriWorkspaceType
-        esriFileSystemWorkspace = 0
         esriLocalDatabaseWorkspace = 1
         esriRemoteDatabaseWorkspace = 2
     End Enum
 
     Public Enum esriConnectionDBMS
-        esriDBMS_Unknown = 0
         esriDBMS_Oracle = 1
         esriDBMS_PostgreSQL = 5
     End Enum
@@ -82,7 +80,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IFIDSet
         Function Count() As Integer
-        Sub Add(ByVal id As Integer)
     End Interface
 
     Public Interface IFIDSet2
