@@ -87,7 +87,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             If v Is Nothing Then Return DBNull.Value
             If TypeOf v Is Point Then Return New NpgsqlPoint(v.X, v.Y)
             If Not TypeOf v Is PointList Then Return v
-            Dim points = DirectCast(v, PointList).Vertices.Select(Function(p) New NpgsqlPoint(p.X, p.Y))
+            Dim points = DirectCast(v, PointList).Points.Select(Function(p) New NpgsqlPoint(p.X, p.Y))
             Return If(TypeOf v Is Polygon, CObj(New NpgsqlPolygon(points)), New NpgsqlPath(points, True))
         End Function
 

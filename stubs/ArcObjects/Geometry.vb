@@ -81,7 +81,7 @@ Namespace ESRI.ArcGIS.Geometry
     Public MustInherit Class PointList
         Inherits Geometry
         Implements IPointCollection
-        Protected ReadOnly Points As New List(Of IPoint)
+        Friend ReadOnly Points As New List(Of IPoint)
 
         Protected Sub New(ByVal vertices As IEnumerable(Of IPoint))
             For Each p In vertices
@@ -108,12 +108,6 @@ Namespace ESRI.ArcGIS.Geometry
         Public Overrides Function ToString() As String
             Return "(" & String.Join(", ", Points) & ")"
         End Function
-
-        Friend ReadOnly Property Vertices As List(Of IPoint)
-            Get
-                Return Points
-            End Get
-        End Property
     End Class
 
     Public Class Polyline
