@@ -13,6 +13,7 @@ Module Host
     Private ReadOnly TheApplication As New ESRI.ArcGIS.Framework.Application
     Private TheWorkspace As Workspace
     Private Command As clsEditorID
+    Private ReadOnly Input As New Collections.Concurrent.BlockingCollection(Of String)
 
     <STAThread>
     Sub Main()
@@ -23,21 +24,31 @@ Module Host
         Command = New clsEditorID()
         Command.OnCreate(TheApplication)
         Console.WriteLine(Status())
-        Dim line = Console.ReadLine()
-        While line IsNot Nothing AndAlso line.Trim() <> "quit"
+        ' Standard input is read on a second thread; each line runs here, and the command's dialogs stay open and
+        ' working between lines, as in the host.
+        Dim reader As New Threading.Thread(AddressOf ReadInput) With {.IsBackground = True}
+        reader.Start()
+        Dim line As String = Nothing
+        While Not Input.IsCompleted
+            Application.DoEvents()
+            If Not Input.TryTake(line, 20) Then Continue While
+            If line.Trim() = "quit" Then Exit While
             Dim words = line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
             Try
                 If words.Length > 0 Then Console.WriteLine(Run(words))
             Catch ex As Exception
                 Console.WriteLine("error: " & ex.Message)
             End Try
-            ' A dialog of the command stays open and working until it is closed or hidden.
-            While Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Visible)
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            End While
+        End While
+    End Sub
+
+    Private Sub ReadInput()
+        Dim line = Console.ReadLine()
+        While line IsNot Nothing
+            Input.Add(line)
             line = Console.ReadLine()
         End While
+        Input.CompleteAdding()
     End Sub
 
     Private ReadOnly Property Document As MxDocument
@@ -59,6 +70,8 @@ Module Host
                 TheApplication.Editor.StopEditing(words(1) = "save")
                 Return If(words(1) = "save", "saved; ", "discarded; ") & Status()
             Case "click"
+                ' The host greys the button out and calls nothing while the command is disabled.
+                If Not Command.Enabled Then Return "the command is disabled"
                 Command.OnClick()
                 Return "clicked"
             Case "create"

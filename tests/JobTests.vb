@@ -201,16 +201,20 @@ Public Class JobTests
 
     <Fact>
     Public Sub Job14_DocumentNewOpenClose()
-        Using s As New Session("DROP TABLE IF EXISTS abvead_p; CREATE TABLE abvead_p (objectid serial PRIMARY KEY, shape point);")
-            s.Start()
-            s.Document.Create()
-            Assert.False(s.Command.Enabled)
-            s.Document.Open(s.Workspace)
-            Assert.Equal({"hooned", "teed"}, Enumerable.Range(0, s.Document.FocusMap.LayerCount).Select(Function(i) s.Document.FocusMap.Layer(i).Name))
-            s.Command.OnClick()
-            s.Document.Close()
-            Assert.False(s.Command.InfoDialog.Visible)
-        End Using
+        Try
+            Using s As New Session("DROP TABLE IF EXISTS abvead_p; CREATE TABLE abvead_p (objectid serial PRIMARY KEY, shape point);")
+                s.Start()
+                s.Document.Create()
+                Assert.False(s.Command.Enabled)
+                s.Document.Open(s.Workspace)
+                Assert.Equal({"hooned", "teed"}, Enumerable.Range(0, s.Document.FocusMap.LayerCount).Select(Function(i) s.Document.FocusMap.Layer(i).Name))
+                s.Command.OnClick()
+                s.Document.Close()
+                Assert.False(s.Command.InfoDialog.Visible)
+            End Using
+        Finally
+            Session.Execute("DROP TABLE abvead_p;")
+        End Try
     End Sub
 
     <Fact>

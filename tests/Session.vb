@@ -30,10 +30,7 @@ Public Class Session
     Public Sub New(Optional ByVal sql As String = "", Optional ByVal log As String = Nothing)
         If Directory.Exists(Folder) Then Directory.Delete(Folder, True)
         My.Settings.Reload()
-        Using connection As New NpgsqlConnection(ConnectionString), command As New NpgsqlCommand(File.ReadAllText(Path.Combine(Example, "geodatabase.sql")) & sql, connection)
-            connection.Open()
-            command.ExecuteNonQuery()
-        End Using
+        Execute(File.ReadAllText(Path.Combine(Example, "geodatabase.sql")) & sql)
         If log IsNot Nothing Then
             Directory.CreateDirectory(Path.GetDirectoryName(Utils.GetLogFileName()))
             File.WriteAllText(Utils.GetLogFileName(), log)
@@ -44,6 +41,13 @@ Public Class Session
         Document.Open(Workspace)
         Command = New clsEditorID()
         Command.OnCreate(App)
+    End Sub
+
+    Public Shared Sub Execute(ByVal sql As String)
+        Using connection As New NpgsqlConnection(ConnectionString), command As New NpgsqlCommand(sql, connection)
+            connection.Open()
+            command.ExecuteNonQuery()
+        End Using
     End Sub
 
     Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
