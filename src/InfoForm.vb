@@ -63,15 +63,15 @@ Partial Public Class InfoForm
             End If
 
             EditorId.HeightSourceCode = EditorId.FindHSCode(Allikas)
-            My.Settings.Heightsource = CDec(EditorId.HeightSourceCode)
             If EditorId.HeightSourceCode = -1 Then
                 EditorId.setM_checked(False)
                 clsEditorID.m_pOn = False
                 Utils.LogError("Mingi jama kõrgusallikatega!", "E")
-                MessageBox.Show("Mingi jama kõrgusallikatega!" & Environment.NewLine & "Allikas: " & HeightSourceCombo.Text)
+                MessageBox.Show("Mingi jama kõrgusallikatega!" & Environment.NewLine & "Allikas: " & Allikas)
                 Me.Hide()
                 Exit Sub
             End If
+            My.Settings.Heightsource = CDec(EditorId.HeightSourceCode)
         End If
 
         If eventSender Is Nothing And ConfForm.viga Then

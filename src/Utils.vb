@@ -106,13 +106,13 @@ Module Utils
                     End If
                 Next
             End If
+            TrimComplete2 = Left(TrimComplete2, lLen)
             ' The text is cut at the first NUL character, and anything after it is dropped.
             Char_0 = TrimComplete2.IndexOf(Convert.ToChar(0))
             If Char_0 >= 0 Then
                 TrimComplete2 = Left(TrimComplete2, Char_0)
             End If
         End If
-        MessageBox.Show(TrimComplete2)
         Return TrimComplete2
     End Function
 
@@ -217,7 +217,7 @@ Module Utils
             ' Name1 must be Name2 qualified by a dot prefix. "SCHEMA.ROADS" matches "ROADS", but
             ' "MYROADS" does not because the character before "ROADS" is not ".".
             If Name1.EndsWith(Name2, StringComparison.CurrentCultureIgnoreCase) Then
-                Dim Pos1 As Integer = Name1.IndexOf(Name2, StringComparison.CurrentCultureIgnoreCase)
+                Dim Pos1 As Integer = Name1.Length - Name2.Length
                 If Pos1 > 0 Then
                     If Name1.Substring(Pos1 - 1, 1) = "." Then
                         Return True
@@ -294,7 +294,7 @@ Module Utils
                 End Try
                 'get layer from map if we need to select
                 If SelectErrors Then
-                    pLayer = New FeatureLayer 'init layer as we dont know if there is one
+                    pLayer = Nothing 'no layer until one of the class's name is found
                     Dim en As IEnumLayer
                     en = pMxDoc.FocusMap.Layers(Nothing, True)
                     Dim l As ILayer 'ESRI Layer
@@ -389,8 +389,9 @@ Module Utils
                                 pWhere = abkontroll.ABKFuncs.conf.IDFieldName & pWhere.Trim(",") & ")"
                                 pQFilter.WhereClause = pWhere
                                 ' A non-Nothing pTable means the class opened only as a table, so
-                                ' there is no layer to select in.
-                                If SelectErrors And pTable Is Nothing Then 'skip selections for belonging tables
+                                ' there is no layer to select in; nor is there for a class whose
+                                ' name no layer in the map has.
+                                If SelectErrors And pTable Is Nothing And pLayer IsNot Nothing Then 'skip selections for belonging tables
                                     'select new error features
                                     Dim pLyrFeatSel As IFeatureSelection
                                     pLyrFeatSel = pLayer
@@ -592,13 +593,14 @@ Module Utils
         Dim lines As String() = File.ReadAllLines(LogFileName, System.Text.Encoding.Default)
         Dim sLines As String = ""
         Dim t As DateTime = DateTime.Now
-        Dim dt As DateTime
+        Dim dt As DateTime = t
+        Dim lineDate As DateTime
         Dim days, expiredLines As Integer
         expiredLines = 0
         For Each line As String In lines
-            ' Convert.ToDateTime uses the current culture. A line whose date part does not parse
-            ' throws out of this method before the file is rewritten, so the file stays unchanged.
-            dt = Convert.ToDateTime(Mid(line, 3, 10))
+            ' The date is parsed in the current culture. A line whose date part does not parse, such
+            ' as the second line of a message with a line break, goes with the line above it.
+            If DateTime.TryParse(Mid(line, 3, 10), lineDate) Then dt = lineDate
             days = (t - dt).Days 'difference between dates in days
             ' Entries less than 365 whole days old are kept. An entry 364 days old stays; one 365
             ' or more days old is dropped.

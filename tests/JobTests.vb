@@ -1,4 +1,4 @@
-Imports ESRI.ArcGIS.ADF.CATIDs
+﻿Imports ESRI.ArcGIS.ADF.CATIDs
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geometry
 
@@ -230,15 +230,16 @@ Public Class JobTests
     <Fact>
     Public Sub Job16_Log()
         Using s As New Session()
-            Utils.LogError("uus rida", "W")
-            File.AppendAllText(Utils.GetLogFileName(), "I " & Today.AddDays(-364) & " " & TimeOfDay & " - jääb" & vbCrLf & "I " & Today.AddDays(-365) & " " & TimeOfDay & " - läheb" & vbCrLf)
+            Utils.LogError("uus rida" & vbCrLf & "jätk", "W")
+            File.AppendAllText(Utils.GetLogFileName(), "I " & Today.AddDays(-364) & " " & TimeOfDay & " - jääb" & vbCrLf & "I " & Today.AddDays(-365) & " " & TimeOfDay & " - läheb" & vbCrLf & "jätk" & vbCrLf)
             Utils.ClearLogFile()
             Dim lines = File.ReadAllLines(Utils.GetLogFileName())
-            Assert.Equal(3, lines.Length)
+            Assert.Equal(4, lines.Length)
             Assert.StartsWith("W " & Today, lines(0))
             Assert.EndsWith(" - uus rida", lines(0))
-            Assert.EndsWith(" - jääb", lines(1))
-            Assert.EndsWith(" - Logifaili puhastamine: kustutatud 1 rida", lines(2))
+            Assert.Equal("jätk", lines(1))
+            Assert.EndsWith(" - jääb", lines(2))
+            Assert.EndsWith(" - Logifaili puhastamine: kustutatud 2 rida", lines(3))
         End Using
     End Sub
 

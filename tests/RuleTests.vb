@@ -1,3 +1,4 @@
+Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geometry
 
 ''' <summary>The rules, branches and error paths that the jobs rest on.</summary>
@@ -108,6 +109,21 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub SelectingErrorsSkipsAClassWithoutALayerOfItsName()
+        Using s As New Session()
+            Session.UseQualityCheck()
+            s.Start()
+            CType(s.Document.FocusMap.Layer(0), FeatureLayer).Name = "Hooned kaardil"
+            s.Create("hooned", Session.Square(20, 20))
+            s.Create("teed", New Polyline(New Point(0, 0), New Point(5, 5), New Point(5, 5)), "nimi", "Tee")
+            Utils.RunABKontroll(True, s.App.Editor, s.Command.ErrDialog)
+            Assert.Empty(s.Messages)
+            Assert.Equal(2, s.Command.ErrDialog.TestErrors.Items.Count)
+            Assert.Equal({2}, CType(s.Document.FocusMap.Layer(1), FeatureLayer).SelectedIDs)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AQualityCheckTurnedOnWithRakendaRunsOnSave()
         Using s As New Session()
             s.Start()
@@ -162,6 +178,15 @@ Public Class RuleTests
         Assert.Equal("a" & vbTab & "b", Utils.TrimComplete(vbTab & " a" & vbTab & "b" & vbCrLf))
         Assert.Equal("", Utils.TrimComplete(" " & vbLf))
         Assert.Equal("", Utils.TrimComplete(""))
+    End Sub
+
+    <Fact>
+    Public Sub TrimComplete2DropsControlCharactersAtBothEndsWithoutAMessage()
+        Using s As New Session()
+            Assert.Equal("a" & vbTab & "b", Utils.TrimComplete2(vbTab & " a" & vbTab & "b" & vbCrLf))
+            Assert.Equal("a", Utils.TrimComplete2(" a" & Chr(0) & "b "))
+            Assert.Empty(s.Messages)
+        End Using
     End Sub
 
     <Fact>
