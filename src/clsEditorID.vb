@@ -56,7 +56,7 @@ Partial Public Class clsEditorID
 
 #End Region
 
-#Region "Keelduja muutujad"
+#Region "Klassi muutujad"
     Private Const c_sModuleFileName As String = "clsEditorID.cls"
     Private m_pApp As IApplication
     Private m_bCommandInUse As Boolean
@@ -77,7 +77,7 @@ Partial Public Class clsEditorID
     ''' <summary>
     ''' The default warning level; EditorIDSetUp replaces it from My.Settings.Masschanges.
     ''' </summary>
-    Private del_level As Integer = 500
+    Private masschange_level As Integer = 500
     Private count_changes As Integer
 
     Private Use_ABKontroll As Boolean
@@ -112,20 +112,11 @@ Partial Public Class clsEditorID
 #End Region
 
 #Region "Variables"
+    ' Sets whether app is ON or OFF, default = Off (False)
     ''' <summary>
     ''' Shared, so all instances of the command see the same on/off state.
     ''' </summary>
-    Private Shared Property _m_pOn As Boolean
-
-    ' Sets whether app is ON or OFF, default = Off (False)
     Public Shared Property m_pOn As Boolean
-        Get
-            Return _m_pOn
-        End Get
-        Set(ByVal value As Boolean)
-            _m_pOn = value
-        End Set
-    End Property
 
     Public Shared HSDict As New Dictionary(Of String, Object)
     Public Shared DSDict As New Dictionary(Of String, Object)
@@ -185,8 +176,6 @@ Partial Public Class clsEditorID
         Try
             CloseDocumentEditorId()
         Catch ex As Exception
-            Dim st As StackTrace = New StackTrace(ex, True)
-            Dim sf As StackFrame = st.GetFrame(0)
             MyHandleError(ex)
         End Try
     End Sub
@@ -225,8 +214,7 @@ Partial Public Class clsEditorID
             count_changes += 1
             massChanges()
 
-            Dim EditedObject As IObject = obj
-            UpdateEditorID(EditedObject, False)
+            UpdateEditorID(obj, False)
         Catch ex As Exception
             MyHandleError(ex)
         End Try
@@ -237,22 +225,20 @@ Partial Public Class clsEditorID
             If m_pOn = False Then Return
             count_changes += 1
             massChanges()
-            Dim EditedObject As IObject = obj
-            UpdateEditorID(EditedObject, True)
+            UpdateEditorID(obj, True)
         Catch ex As Exception
             MyHandleError(ex)
         End Try
     End Sub
 
     Private Sub massChanges()
-        ' The warning fires after del_level + 1 unsaved changes. The counter then restarts at 0,
-        ' so with 500 it comes again at the 1002nd change. In this class it is reset only here,
-        ' not on save.
-        If count_changes > del_level Then
-            If MsgBox("Hoiatus!  Oled salvestamata muutnud rohkem kui " & del_level & " objekti!" _
-                      & Environment.NewLine _
-                      & "Kui soovid redigeerimised tühistada, siis katkesta muutmissessioon salvestamata.", MsgBoxStyle.OkOnly) Then
-            End If
+        ' The warning fires after masschange_level + 1 unsaved changes. The counter then restarts
+        ' at 0, so with 500 it comes again at the 1002nd change. In this class it is reset only
+        ' here, not on save.
+        If count_changes > masschange_level Then
+            MsgBox("Hoiatus!  Oled salvestamata muutnud rohkem kui " & masschange_level & " objekti!" _
+                   & Environment.NewLine _
+                   & "Kui soovid redigeerimised tühistada, siis katkesta muutmissessioon salvestamata.", MsgBoxStyle.OkOnly)
             count_changes = 0
         End If
     End Sub
@@ -346,7 +332,7 @@ Partial Public Class clsEditorID
                 pRowBuf.Value(lngDateFld) = Now
                 ' This undoes the increment above, so a deletion that reaches the log does not add
                 ' to the mass-change count. massChanges has already run by then.
-                count_changes += -1
+                count_changes -= 1
                 pCursor.InsertRow(pRowBuf)
                 pCursor.Flush()
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
@@ -645,9 +631,9 @@ Partial Public Class clsEditorID
             End If
             ' A Masschanges setting of 0 means the default warning level of 500.
             If My.Settings.Masschanges = 0 Then
-                del_level = 500
+                masschange_level = 500
             Else
-                del_level = My.Settings.Masschanges
+                masschange_level = My.Settings.Masschanges
             End If
             ' The configured data source code must exist in the loaded table, otherwise stamping
             ' would write an unknown code, so the command is switched off.
@@ -814,11 +800,8 @@ Partial Public Class clsEditorID
             pFieldsNames.SetFields()
             '*************************************************************
             ' Set FeatureLayer name
-            Dim pFlds As IFields = inFlayer.FeatureClass.Fields
             pFieldsNames.FeatureName = inFlayer.Name
 
-            Dim arr(7) As String
-            arr = pFieldsNames.Fields
             missing = False
 
             ' Every key of clsFieldInfo.Fields must map to a field on the layer. A missing one is
@@ -1218,7 +1201,6 @@ Partial Public Class clsEditorID
             Dim NindexName As Integer
             Dim NindexCode As Integer
             Dim NindexHSCode As Integer
-            Dim tmp As Object
             Dim DSDictionary As New Dictionary(Of String, Object)
             Dim DSCode As Short
             Dim DBMS As IDatabaseConnectionInfo2
@@ -1302,7 +1284,6 @@ Partial Public Class clsEditorID
             End If
             pCursor = pTable.Search(pQueryFilter, True)
             Combo.Items.Clear()
-            DSDictionary = New Dictionary(Of String, Object)
 
             pRow = pCursor.NextRow
             While Not pRow Is Nothing
@@ -1315,7 +1296,7 @@ Partial Public Class clsEditorID
                     DSCode = CShort(pRow.Value(NindexCode))
 
                     ' Tekitame dictionary, mis hoiab ka datasource koodi ja nime
-                    If DSDictionary.ContainsKey((CStr(DSCode))) Then
+                    If DSDictionary.ContainsKey(CStr(DSCode)) Then
                         ' One duplicate code makes the whole list unusable, because the dictionary
                         ' key is the code as a string. Nothing is returned and setup switches the
                         ' command off.
@@ -1346,7 +1327,7 @@ Partial Public Class clsEditorID
                     End If
 
                     Combo.Items.Add(pRow.Value(NindexName) & "(" & DSCode & ")")
-                    DSDictionary.Add((CStr(DSCode)), pDS)
+                    DSDictionary.Add(CStr(DSCode), pDS)
                 End If
                 pRow = pCursor.NextRow
             End While
