@@ -59,8 +59,7 @@ Module Utils
 
     Public Function FindDictIndex(ByRef DictionaryName As Object, ByRef ItemName As Object) As Object
         'J2quitab Dictionary liikmeid 
-        Dim pDict As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
-        pDict = CType(DictionaryName, Dictionary(Of String, Object))
+        Dim pDict As Dictionary(Of String, Object) = CType(DictionaryName, Dictionary(Of String, Object))
         Dim pDS As DataSource
         For Each KVpair As KeyValuePair(Of String, Object) In pDict
             ' Every value must be a DataSource or the cast throws. Names are compared
@@ -78,7 +77,7 @@ Module Utils
         'instring is the String, 
         Dim sChar As String
         Dim lLen As Integer
-        Dim Char_0 As Short = 0
+        Dim NulPos As Short = 0
         TrimComplete2 = sValue
         sChar = ""
         lLen = sValue.Length
@@ -108,9 +107,9 @@ Module Utils
             End If
             TrimComplete2 = Left(TrimComplete2, lLen)
             ' The text is cut at the first NUL character, and anything after it is dropped.
-            Char_0 = TrimComplete2.IndexOf(Convert.ToChar(0))
-            If Char_0 >= 0 Then
-                TrimComplete2 = Left(TrimComplete2, Char_0)
+            NulPos = TrimComplete2.IndexOf(Convert.ToChar(0))
+            If NulPos >= 0 Then
+                TrimComplete2 = Left(TrimComplete2, NulPos)
             End If
         End If
         Return TrimComplete2
@@ -230,7 +229,6 @@ Module Utils
     Function ContainsFC(ByVal clsTP As List(Of KeyValuePair(Of String, ABKontroll.FeatureClass)), ByVal mcls As String) As List(Of KeyValuePair(Of String, ABKontroll.FeatureClass))
         Dim TPDic As New List(Of KeyValuePair(Of String, ABKontroll.FeatureClass))
         Dim pClassKVP As KeyValuePair(Of String, ABKontroll.FeatureClass)
-        Dim pClassName As String = mcls.ToUpper
         For Each pClassKVP In clsTP
             ' Names are compared in both directions, so either side may carry the qualifier. All
             ' matches are returned, and the list is empty when none match.
@@ -260,14 +258,11 @@ Module Utils
 
             Dim pEnumBstr As IEnumBSTR = pDataChanges.ModifiedClasses
             Dim pLayer As IFeatureLayer = Nothing
-            Dim pLayerName As String = ""
-            Dim pValuedFC As New KeyValuePair(Of String, ABKontroll.FeatureClass) 'FC, kus on muudetud v list jne
 
             Dim pListError As List(Of ABKontroll.TestError)
             Dim pTestErrors As Dictionary(Of String, List(Of ABKontroll.TestError))
             pTestErrors = New Dictionary(Of String, List(Of ABKontroll.TestError))
 
-            Dim nErrCount As Integer
             'muuta empty Dictionary
 
             pClassName = pEnumBstr.Next
@@ -279,7 +274,6 @@ Module Utils
                     ' skipped name comes back and the loop never ends.
                     Continue While 'init while loop
                 End If
-                nErrCount = 0
 
                 pTable = Nothing
                 Try
@@ -311,30 +305,30 @@ Module Utils
                 End If
 
 
-                Dim pAddIDs As IFIDSet2
-                Dim pAddFIDs As IEnumIDs
-                Dim pDelFIDs As IFIDSet2
+                Dim pUpdateFIDs As IFIDSet2
+                Dim pEnumFIDs As IEnumIDs
+                Dim pInsertFIDs As IFIDSet2
                 Dim ID As Integer
-                pAddIDs = pDataChanges.ChangedIDs(pClassName, esriDifferenceType.esriDifferenceTypeUpdateNoChange)
-                pDelFIDs = pDataChanges.ChangedIDs(pClassName, esriDifferenceType.esriDifferenceTypeInsert)
+                pUpdateFIDs = pDataChanges.ChangedIDs(pClassName, esriDifferenceType.esriDifferenceTypeUpdateNoChange)
+                pInsertFIDs = pDataChanges.ChangedIDs(pClassName, esriDifferenceType.esriDifferenceTypeInsert)
 
                 Dim pFsetOp As IFIDSetOperator
-                pFsetOp = pAddIDs
+                pFsetOp = pUpdateFIDs
                 Dim pAllFIDs As IFIDSet2
                 ' Only updated and inserted rows are checked. The result is the union of the
                 ' esriDifferenceTypeUpdateNoChange and esriDifferenceTypeInsert ID sets, so
                 ' deleted rows never reach ProcessFeatureClass.
-                pAllFIDs = pFsetOp.Union(pDelFIDs) 'cause the MAGIC!
+                pAllFIDs = pFsetOp.Union(pInsertFIDs) 'cause the MAGIC!
 
                 Select Case pAllFIDs.Count()
                     Case Is > 0
                         Dim pWhereClause As String = " IN ("
 
-                        pAddFIDs = pAllFIDs.IDs
-                        ID = pAddFIDs.Next
+                        pEnumFIDs = pAllFIDs.IDs
+                        ID = pEnumFIDs.Next
                         While ID <> -1
                             pWhereClause = pWhereClause & CType(ID, String) & ","
-                            ID = pAddFIDs.Next
+                            ID = pEnumFIDs.Next
                         End While
 
                         ' Trim(",") drops the trailing comma left by the loop. For OID field
@@ -473,8 +467,7 @@ Module Utils
                         End If
                         If pObj.ErrorLocations.Count > 0 Then
                             'yes draw location later
-                            Dim pErrorPoints As New List(Of IPoint)
-                            pErrorPoints = pObj.ErrorLocations
+                            Dim pErrorPoints As List(Of IPoint) = pObj.ErrorLocations
                             Dim pErrorPoint As IPoint
                             For Each pErrorPoint In pErrorPoints
                                 'single point
@@ -563,8 +556,6 @@ Module Utils
     Public Sub LogError(ByRef Message As String, Optional ByRef MsgType As String = "E")
         ' E - error, W - warning, I - info, D - debug
         Dim LogFileName As String = GetLogFileName()
-        Dim t As DateTime = TimeOfDay
-        Dim dt As DateTime = Today
         Try
             ' append file, create if not exist
             Using recWriter As StreamWriter = New StreamWriter(File.Open(LogFileName, FileMode.Append), System.Text.Encoding.Default)
@@ -582,8 +573,7 @@ Module Utils
     Friend Function GetLogFileName() As String
         ' The file lives under the per-user local application data folder; the directory is not
         ' created here.
-        Dim su As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Quadaza", "EditorID", "editorid_etak.log")
-        GetLogFileName = su
+        Return System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Quadaza", "EditorID", "editorid_etak.log")
 
     End Function
     Public Sub ClearLogFile()
@@ -656,11 +646,10 @@ Module Utils
 
     Public Function CreateInMemoryFeatureClass(ByVal WS As IWorkspace, ByVal Name As String, ByVal geom As String) As IFeatureClass
         'the geodatabase
-        Dim pWorkspace As IWorkspace = WS
-        Dim pFeatureWorkspace As IFeatureWorkspace = pWorkspace
+        Dim pFeatureWorkspace As IFeatureWorkspace = WS
 
         Dim pDataset As IDataset = Nothing
-        Dim pEnumDataset As IEnumDataset = pWorkspace.Datasets(ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTFeatureClass)
+        Dim pEnumDataset As IEnumDataset = WS.Datasets(ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTFeatureClass)
         pEnumDataset.Reset()
         pDataset = pEnumDataset.Next
 
@@ -676,11 +665,11 @@ Module Utils
                 Using pComRel As ESRI.ArcGIS.ADF.ComReleaser = New ESRI.ArcGIS.ADF.ComReleaser
                     Dim pUpdateCursor As IFeatureCursor = CreateInMemoryFeatureClass.Update(Nothing, False)
                     pComRel.ManageLifetime(pUpdateCursor)
-                    Dim pDfetaure As IFeature = pUpdateCursor.NextFeature
+                    Dim pFeature As IFeature = pUpdateCursor.NextFeature
 
-                    While Not pDfetaure Is Nothing
-                        pDfetaure.Delete()
-                        pDfetaure = pUpdateCursor.NextFeature
+                    While Not pFeature Is Nothing
+                        pFeature.Delete()
+                        pFeature = pUpdateCursor.NextFeature
                     End While
                 End Using
 
@@ -724,8 +713,8 @@ Module Utils
         Dim pGeomDef As IGeometryDef = New GeometryDef
         Dim pGeomDefEdit As IGeometryDefEdit = pGeomDef
         'set the spatial ref.
-        Dim pAPPRO As New ESRI.ArcGIS.Geometry.SpatialReferenceEnvironment
-        Dim pSpatialReference As ISpatialReference = pAPPRO.CreateProjectedCoordinateSystem(3300)
+        Dim pSpatialRefEnv As New ESRI.ArcGIS.Geometry.SpatialReferenceEnvironment
+        Dim pSpatialReference As ISpatialReference = pSpatialRefEnv.CreateProjectedCoordinateSystem(3300)
         Dim pSpatRefResolution As ISpatialReferenceResolution = pSpatialReference
         pSpatRefResolution.ConstructFromHorizon()
         Dim pSpatRefTolerance As ISpatialReferenceTolerance = pSpatialReference
@@ -760,17 +749,17 @@ Module Utils
         Dim feature As IFeature = featureClass.CreateFeature
         feature.Shape = shape
 
-        Dim iID As String = featureClass.FindField(abkontroll.ABKFuncs.conf.IDFieldName)
+        Dim iID As Integer = featureClass.FindField(abkontroll.ABKFuncs.conf.IDFieldName)
         feature.Value(iID) = pErrorObject.ID
 
 
-        Dim iFieldIndex As String = featureClass.FindField("NAHTUSKLASS")
-        feature.Value(iFieldIndex) = pErrorObject.ObjClassName
+        Dim iNahtusklass As Integer = featureClass.FindField("NAHTUSKLASS")
+        feature.Value(iNahtusklass) = pErrorObject.ObjClassName
 
-        Dim iAttriuut As String = featureClass.FindField("ATRIBUUT")
-        feature.Value(iAttriuut) = pErrorObject.FieldName
+        Dim iAtribuut As Integer = featureClass.FindField("ATRIBUUT")
+        feature.Value(iAtribuut) = pErrorObject.FieldName
 
-        Dim iTest As String = featureClass.FindField("TEST")
+        Dim iTest As Integer = featureClass.FindField("TEST")
         feature.Value(iTest) = pErrorObject.Test
 
         feature.Store()
