@@ -95,7 +95,7 @@ Partial Public Class InfoForm
         Try
             ' Any failure to open the PDF, such as a missing file or no associated viewer, falls
             ' to the message below.
-            Process.Start((My.Application.Info.DirectoryPath & "\editorid_etak.pdf"))
+            Process.Start(My.Application.Info.DirectoryPath & "\editorid_etak.pdf")
         Catch ex As Exception
             MessageBox.Show("Ei leitud programmi kasutusjuhendi (.pdf formaadis) avamiseks", "ETAK Editor ID", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try

@@ -42,11 +42,9 @@ Public Class clsFieldInfo
 
 	Public ReadOnly Property Fields()
 		Get
-			Dim arrFields(7) As String
-			' Callers get this same array, not a copy. The array created above is dropped, and
-			' changes a caller makes to the result show up in FieldNames.
-			arrFields = FieldNames
-			Fields = arrFields
+			' Callers get this same array, not a copy, and changes a caller makes to the result
+			' show up in FieldNames.
+			Fields = FieldNames
 		End Get
 	End Property
 
