@@ -7,7 +7,7 @@ Public Class JobTests
     Private Shared ReadOnly User As String = Utils.GetUserName()
 
     <Fact>
-    Public Sub Job01_LoadTheCommand()
+    Public Sub LoadTheCommand()
         clsEditorID.RegisterFunction(GetType(clsEditorID))
         Assert.Contains("HKEY_CLASSES_ROOT\CLSID\{cce896a0-2aa6-454f-983a-23b3c99eab17}", MxCommands.Keys)
         Using s As New Session(log:="E " & Today.AddYears(-2) & " " & TimeOfDay & " - vana" & vbCrLf & "E " & Today & " " & TimeOfDay & " - uus" & vbCrLf)
@@ -24,7 +24,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job02_SetUpAtStartOfEditing()
+    Public Sub SetUpAtStartOfEditing()
         Using s As New Session()
             My.Settings.LogAll = True
             s.Start()
@@ -38,7 +38,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job03_StampANewFeature()
+    Public Sub StampANewFeature()
         Using s As New Session()
             s.Start()
             Dim f = s.Feature("hooned", s.Create("hooned", Session.Square(20, 20), "nimi", "Uus").OID)
@@ -52,7 +52,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job04_StampAChangedFeature()
+    Public Sub StampAChangedFeature()
         Using s As New Session()
             s.Start()
             Session.Store(s.Feature("teed", 1), "nimi", "Uus nimi")
@@ -69,7 +69,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job05_LogADeletion()
+    Public Sub LogADeletion()
         Using s As New Session()
             s.Start()
             s.Feature("hooned", 1).Delete()
@@ -81,7 +81,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job06_WarnOnMassChanges()
+    Public Sub WarnOnMassChanges()
         Using s As New Session()
             My.Settings.Masschanges = 2
             s.Start()
@@ -96,7 +96,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job07_ShowTheInfoDialog()
+    Public Sub ShowTheInfoDialog()
         Using s As New Session()
             s.Start()
             s.Command.OnClick()
@@ -110,7 +110,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job08_ApplyAChosenSource()
+    Public Sub ApplyAChosenSource()
         Using s As New Session()
             s.Start()
             s.Command.OnClick()
@@ -125,7 +125,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job09_CloseTheInfoDialog()
+    Public Sub CloseTheInfoDialog()
         Using s As New Session()
             s.Start()
             s.Command.OnClick()
@@ -140,7 +140,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job10_EditTheSettings()
+    Public Sub EditTheSettings()
         Using s As New Session()
             s.Start()
             s.Command.OnClick()
@@ -157,7 +157,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job11_OpenTheManual()
+    Public Sub OpenTheManual()
         Using s As New Session()
             s.Start()
             s.Command.OnClick()
@@ -167,7 +167,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job12_QualityCheckOnSave()
+    Public Sub QualityCheckOnSave()
         Using s As New Session()
             Session.UseQualityCheck()
             s.Start()
@@ -184,7 +184,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job13_LayerAddedWhileEditing()
+    Public Sub LayerAddedWhileEditing()
         Using s As New Session()
             My.Settings.LogAll = True
             s.Start()
@@ -200,7 +200,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job14_DocumentNewOpenClose()
+    Public Sub DocumentNewOpenClose()
         Try
             Using s As New Session("DROP TABLE IF EXISTS abvead_p; CREATE TABLE abvead_p (objectid serial PRIMARY KEY, shape point);")
                 s.Start()
@@ -218,7 +218,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job15_StopEditing()
+    Public Sub StopEditing()
         Using s As New Session()
             s.Start()
             Assert.True(s.Command.Enabled)
@@ -228,7 +228,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job16_Log()
+    Public Sub WriteAndTrimTheLog()
         Using s As New Session()
             Utils.LogError("uus rida" & vbCrLf & "jätk", "W")
             File.AppendAllText(Utils.GetLogFileName(), "I " & Today.AddDays(-364) & " " & TimeOfDay & " - jääb" & vbCrLf & "I " & Today.AddDays(-365) & " " & TimeOfDay & " - läheb" & vbCrLf & "jätk" & vbCrLf)
@@ -244,7 +244,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job17_SourceLookUps()
+    Public Sub SourceLookUps()
         Using s As New Session()
             s.Start()
             Assert.Equal("3", s.Command.FindDSCode("Põhikaart(3)"))
